@@ -163,7 +163,7 @@ Public Class ProjectSJClass
                     End If
 
                     ' The next id is max(id)+1 of the parameter table, read before every insert.
-                    Dim nextId As String = SqlDbOperating.DBOperationClass.GetTableNextID(updatePareTable).ToString
+                    Dim nextId As String = GetTableNextID(updatePareTable).ToString
                     ' The four values are positional: item id, new id, name, value.
                     sql = "insert into " + updatePareTable + " values(?,?,?,?)"
                     SqlDbOperating.g_db.SqlParameters.Clear()
