@@ -62,13 +62,15 @@ Public Class ProjectSJClass
 
                 Dim name As String = dr("name").ToString
 
-                ' Only the first row per type+item key is kept, so each list holds one parameter
-                ' row. The key joins the two names with no separator, for example "基础梁" + "土方外运",
-                ' and UpdataCountParemet builds its lookup key the same way.
+                ' Each type+item key gathers all its parameter rows. The key joins the two names with
+                ' no separator, for example "基础梁" + "土方外运", and UpdataCountParemet builds its
+                ' lookup key the same way.
                 If pub_cpt_countCol.ContainsKey(typeName + name) = False Then
                     Dim lashd As New List(Of DataRow)
                     lashd.Add(dr)
                     pub_cpt_countCol.Add(typeName + name, lashd)
+                Else
+                    pub_cpt_countCol(typeName + name).Add(dr)
                 End If
             Next
         End If
@@ -154,7 +156,7 @@ Public Class ProjectSJClass
 
                 For Each drAdd As DataRow In lashd
                     '添加参数，如果已经添加，数值不变，如果没有添加，默认
-                    Dim modelName As String = drAdd("name").ToString
+                    Dim modelName As String = drAdd("addanme").ToString
                     Dim value As String = drAdd("value").ToString
                     ' A name that already had a value keeps it; otherwise the master default is
                     ' written.
@@ -174,7 +176,7 @@ Public Class ProjectSJClass
                     SqlDbOperating.g_db.ExecSQLPara(sql, True)
                     ' Example: two parameters 卷起高度 with value 100 and 垫层厚度 with value 100 give
                     ' "卷起高度(100),垫层厚度(100)" after the trailing comma is trimmed.
-                    addStr += drAdd("name").ToString + "(" + value + "),"
+                    addStr += drAdd("addanme").ToString + "(" + value + "),"
                 Next
                 If addStr <> "" Then
                     addStr = addStr.TrimEnd(",")
