@@ -6,7 +6,6 @@ Namespace Global.Func
         Private progressForm As Form = Nothing
 
         Public Sub StartProgress(ByVal text As String)
-            EndProgress()
             progressForm = New Form With {.Text = text, .Width = 320, .Height = 90, .ControlBox = False,
                 .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterScreen}
             progressForm.Controls.Add(New ProgressBar With {.Style = ProgressBarStyle.Marquee, .Dock = DockStyle.Bottom})
