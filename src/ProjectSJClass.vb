@@ -252,6 +252,7 @@ Public Class ProjectSJClass
 
         Catch ex As Exception
             MsgBox("数据库升级失败！", , "提示")
+            Return False
         Finally
             g_MarqueeProgressClass.EndProgress()
         End Try
@@ -595,6 +596,7 @@ Public Class ProjectSJClass
         g_db.ExecSQLPara(strSql, True)
         strSql = "select * from ins_cpt_calc_method"
         md.QueryInterfacePara(strSql, ds, "")
+        md.Dispose()
         ' ins_cpt_calc_method was already emptied at 527. A rule file without rows leaves it
         ' empty.
         If ds Is Nothing OrElse ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Exit Sub
@@ -697,6 +699,7 @@ Public Class ProjectSJClass
                 g_db.ExecSQLPara(strSql, True)
             Next
         Next
+        md.Dispose()
         ' The master sys_default_userdefine_calcrule is recopied after every run of this method.
         DbSj3064(g_db, mindb) '新增计算规则-->更新公式的参数
     End Sub
@@ -1702,9 +1705,9 @@ Public Class ProjectSJClass
         strsql = "delete from pub_cpt_Rule"
         g_db.ExecSQLPara(strsql, True)
         For Each dr As DataRow In ds.Tables(0).Rows
-            If String.IsNullOrEmpty(CStr(dr("id"))) Then Continue For
-            If String.IsNullOrEmpty(CStr(dr("typeName"))) Then Continue For
-            If String.IsNullOrEmpty(CStr(dr("KeyWord"))) Then Continue For
+            If String.IsNullOrEmpty(dr("id").ToString) Then Continue For
+            If String.IsNullOrEmpty(dr("typeName").ToString) Then Continue For
+            If String.IsNullOrEmpty(dr("KeyWord").ToString) Then Continue For
             Dim id As String = CStr(dr("id"))
             Dim typeName As String = CStr(dr("typeName"))
             Dim keyWord As String = CStr(dr("KeyWord"))
