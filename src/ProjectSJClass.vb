@@ -39,7 +39,7 @@ Public Class ProjectSJClass
 
     '数据迁移中规则名称更新
     Public Sub SjCountParmate(ByVal countId As List(Of String))
-        '1. 查询出所有添加的系数项(包括标高：楼层标高、楼层高度、垫层标高)
+        '查询出所有添加的系数项(包括标高：楼层标高、楼层高度、垫层标高)
         Dim strsql1 As String = "select c.id as addid,c.pid as addpid,c.value,c.name as addanme ,a.pid,a.id,a.name,a.condition,b.typename " +
         "from pub_cpt_addparam c, pub_cpt_count as a " +
         "left join pub_cpt_class as b ON a.pid=b.id where c.pid=a.id order by c.pid"
@@ -47,7 +47,7 @@ Public Class ProjectSJClass
         Dim ds As DataSet = Nothing
         SqlDbOperating.g_db.SqlParameters.Clear()
         SqlDbOperating.g_db.QueryInterfacePara(strsql1, ds)
-        '2.根据构件名称、项目名称保存系数值
+        '根据构件名称、项目名称保存系数值
         '构件名称+项目名称
         Dim pub_cpt_countCol As New Dictionary(Of String, List(Of DataRow))
 
@@ -74,12 +74,12 @@ Public Class ProjectSJClass
                 End If
             Next
         End If
-        '3 更新表系数值
-        '3.1查询表sys_cpt_zdy_detail
+        '更新表系数值
+        '查询表sys_cpt_zdy_detail
         Dim Usercptsql As String = "select a.id,a.pid,a.parent_id,a.qd_no,a.qd_name,a.qd_dw,a.countitem,a.property,a.addstr," +
                                 "a.calcrule,a.express,a.yl1,a.yl2,b.typename FROM sys_cpt_zdy_detail as a LEFT JOIN pub_cpt_class as b ON a.pid=b.id"
         UpdataCountParemet(Usercptsql, pub_cpt_countCol, "sys_cpt_zdy_detail_add", "sys_cpt_zdy_detail")
-        '3.2查询表sys_cpt_item_detail
+        '查询表sys_cpt_item_detail
         Dim ItemCptsql As String = "select a.pid,a.id,a.countitem,b.typename from " +
                                    "sys_cpt_item_detail a left join pub_cpt_class b on a.pid=b.id"
         UpdataCountParemet(ItemCptsql, pub_cpt_countCol, "sys_cpt_item_detail_add", "sys_cpt_item_detail")
@@ -89,12 +89,12 @@ Public Class ProjectSJClass
                                   "left join pub_cpt_item b on b.id=a.pid left join pub_cpt_class c on c.id=b.pid"
         UpdataCountParemet(Pubcptsql, pub_cpt_countCol, "ins_cpt_item_detail_add", "pub_cpt_item_detail")
     End Sub
-    '3.修改参数表
+    '修改参数表
     Public Sub UpdataCountParemet(ByVal sql As String, ByVal pub_cpt_countCol As Dictionary(Of String, List(Of DataRow)), ByVal updatePareTable As String, ByVal tableName As String)
         '获取添加参数集合
         Dim updateDs As DataSet = Nothing
         ' Every parameter row is read here, before the loop below deletes any of them. That
-        ' earlier read is what lets a value the user already set survive the delete at 121 and be
+        ' earlier read is what lets a value the user already set survive the delete below and be
         ' written back.
         Dim selectsql As String = "select * from " & updatePareTable
         updateDs = Nothing
@@ -135,7 +135,7 @@ Public Class ProjectSJClass
                 Dim modelTempcol As New Collection
 
                 ' All parameters of this item are removed and rebuilt from the master list. The
-                ' select text held in sql has already run at 105, so reusing the variable does not
+                ' select text held in sql has already run above, so reusing the variable does not
                 ' affect the loop.
                 sql = "delete from " + updatePareTable + " where pid=?"
                 SqlDbOperating.g_db.SqlParameters.Clear()
@@ -191,7 +191,7 @@ Public Class ProjectSJClass
         End If
 
     End Sub
-    '4.更新结构层构件中部分规则中的项目名称（数据库版本“4.1.1.6”）  此处不是比较单位，而是规则中的项目名称。
+    '更新结构层构件中部分规则中的项目名称（数据库版本“4.1.1.6”）  此处不是比较单位，而是规则中的项目名称。
     Public Sub SjCountName(pjNo As String)
 
         Select Case pjNo
@@ -435,7 +435,7 @@ Public Class ProjectSJClass
         If nostr = "4.1.1.9" Then
             DbSj4119(g_db)
         End If
-        '第一步：更新之前的数据表
+        '更新之前的数据表
         SjCountName(nostr)
     End Sub
 
@@ -597,7 +597,7 @@ Public Class ProjectSJClass
         strSql = "select * from ins_cpt_calc_method"
         md.QueryInterfacePara(strSql, ds, "")
         md.Dispose()
-        ' ins_cpt_calc_method was already emptied at 527. A rule file without rows leaves it
+        ' ins_cpt_calc_method was already emptied above. A rule file without rows leaves it
         ' empty.
         If ds Is Nothing OrElse ds.Tables.Count = 0 OrElse ds.Tables(0).Rows.Count = 0 Then Exit Sub
         For Each dr As DataRow In ds.Tables(0).Rows
@@ -943,7 +943,7 @@ Public Class ProjectSJClass
         sqlList.Add("pub_cpt_ZDYgjblname")
         Dim strSql As String = ""
         Dim ds As New DataSet
-        ' bz is read from the project before the delete at 858, so notes already entered survive
+        ' bz is read from the project before the delete below, so notes already entered survive
         ' the reload. The filter bz<>'' also leaves out NULL values.
         strSql = "select * from pub_cpt_zdygjname where bz<>''"
         SqlDbOperating.g_db.SqlParameters.Clear()
