@@ -66,9 +66,9 @@ Public Class ProjectSJClass
                 ' no separator, for example "基础梁" + "土方外运", and UpdataCountParemet builds its
                 ' lookup key the same way.
                 If pub_cpt_countCol.ContainsKey(typeName + name) = False Then
-                    Dim lashd As New List(Of DataRow)
-                    lashd.Add(dr)
-                    pub_cpt_countCol.Add(typeName + name, lashd)
+                    Dim paramRows As New List(Of DataRow)
+                    paramRows.Add(dr)
+                    pub_cpt_countCol.Add(typeName + name, paramRows)
                 Else
                     pub_cpt_countCol(typeName + name).Add(dr)
                 End If
@@ -108,9 +108,9 @@ Public Class ProjectSJClass
                 If updateParDic.ContainsKey(cptId) Then
                     updateParDic(cptId).Add(dr)
                 Else
-                    Dim lashd As New List(Of DataRow)
-                    lashd.Add(dr)
-                    updateParDic.Add(cptId, lashd)
+                    Dim paramRows As New List(Of DataRow)
+                    paramRows.Add(dr)
+                    updateParDic.Add(cptId, paramRows)
                 End If
 
             Next
@@ -127,7 +127,7 @@ Public Class ProjectSJClass
                 If pub_cpt_countCol.ContainsKey(typeName + countitem) = False Then
                     Continue For
                 End If
-                Dim lashd As List(Of DataRow) = pub_cpt_countCol(typeName + countitem)
+                Dim paramRows As List(Of DataRow) = pub_cpt_countCol(typeName + countitem)
                 Dim itemId As String = dr("id").ToString
                 '添加系数字符串
                 Dim addStr As String = ""
@@ -154,7 +154,7 @@ Public Class ProjectSJClass
                     Next
                 End If
 
-                For Each drAdd As DataRow In lashd
+                For Each drAdd As DataRow In paramRows
                     '添加参数，如果已经添加，数值不变，如果没有添加，默认
                     Dim modelName As String = drAdd("addanme").ToString
                     Dim value As String = drAdd("value").ToString
@@ -214,8 +214,8 @@ Public Class ProjectSJClass
         ' first pass.
         Dim CurNo As String = GetCurNo(g_db) '可能大于1条记录
 
-        Dim g_MarqueeProgressClass As New MarqueeProgressClass
-        g_MarqueeProgressClass.StartProgress("正在升级工程...")
+        Dim marqueeProgress As New MarqueeProgressClass
+        marqueeProgress.StartProgress("正在升级工程...")
 
         Try
             Do While True
@@ -254,7 +254,7 @@ Public Class ProjectSJClass
             MsgBox("数据库升级失败！", , "提示")
             Return False
         Finally
-            g_MarqueeProgressClass.EndProgress()
+            marqueeProgress.EndProgress()
         End Try
 
         Return True
@@ -363,15 +363,15 @@ Public Class ProjectSJClass
                     ' Rows need a numeric revitId and a numeric value; others are skipped.
                     If revitId Is Nothing OrElse revitId = "" Then Continue For
                     If Not IsNumeric(revitId) Then Continue For
-                    Dim vlue As String = dr("value").ToString
-                    If vlue Is Nothing OrElse vlue = "" Then Continue For
-                    If Not IsNumeric(vlue) Then Continue For
+                    Dim value As String = dr("value").ToString
+                    If value Is Nothing OrElse value = "" Then Continue For
+                    If Not IsNumeric(value) Then Continue For
                     Dim elem As Element = doc.GetElement(New ElementId(CInt(revitId)))
                     If elem Is Nothing Then Continue For
                     ' Only FamilySymbol elements, that is element types, are processed.
                     If TypeOf elem Is FamilySymbol = False Then Continue For
                     Dim cpt_Id As Integer = CInt(dr("id").ToString)
-                    Dim Id As Integer = CInt(vlue)
+                    Dim Id As Integer = CInt(value)
                     Dim name As String = dr("name").ToString
                     Dim gjshow As Boolean = True
                     Dim gjordercol As Integer = 0
@@ -647,17 +647,17 @@ Public Class ProjectSJClass
         If System.IO.File.Exists(dir) = False Then Exit Sub
         Dim md As New DbClass
         md.DbLogin(dir, "<db-password>")
-        Dim ds1_1 As DataSet = Nothing
+        Dim ruleDs As DataSet = Nothing
         Dim tableList As New List(Of String)
         tableList.Add("ins_cpt_userdefine_calcrule")
 
         For Each str As String In tableList
-            ds1_1 = Nothing
+            ruleDs = Nothing
             strSql = "select * from " & str
-            md.QueryInterfacePara(strSql, ds1_1, "")
-            If ds1_1 Is Nothing OrElse ds1_1.Tables.Count = 0 OrElse ds1_1.Tables(0).Rows.Count = 0 Then Continue For
+            md.QueryInterfacePara(strSql, ruleDs, "")
+            If ruleDs Is Nothing OrElse ruleDs.Tables.Count = 0 OrElse ruleDs.Tables(0).Rows.Count = 0 Then Continue For
 
-            For Each dr As DataRow In ds1_1.Tables(0).Rows
+            For Each dr As DataRow In ruleDs.Tables(0).Rows
                 Dim id As String = dr("pid").ToString
                 Dim values As String = ""
                 g_db.SqlParameters.Clear()
@@ -775,24 +775,24 @@ Public Class ProjectSJClass
     Private Sub DbSj3065(ByVal g_db As DbClass)
         ' lb is filled only for rows with fid < 0 whose gh is a key of the rebar type collection.
         ' Other rows keep their lb.
-        Dim mariage As Collection = PublicDataProcessing.RebarDBClass.NewGetGJTypeCol() '获取钢筋类型集合
-        Dim g_str_Sql As String = "select * from gj_compute_result where fid<0"
+        Dim gjTypeCol As Collection = PublicDataProcessing.RebarDBClass.NewGetGJTypeCol() '获取钢筋类型集合
+        Dim strsql As String = "select * from gj_compute_result where fid<0"
         Dim ds As DataSet = Nothing
         g_db.SqlParameters.Clear()
 
-        g_db.QueryInterfacePara(g_str_Sql, ds, "")
+        g_db.QueryInterfacePara(strsql, ds, "")
         If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim pjstr As String = dr("gh").ToString
-                If mariage.Contains(pjstr) = False Then
+                Dim gh As String = dr("gh").ToString
+                If gjTypeCol.Contains(gh) = False Then
                     Continue For
                 End If
-                Dim lb As String = mariage(pjstr).ToString
-                g_str_Sql = "update gj_compute_result set lb=? where id=?"
+                Dim lb As String = gjTypeCol(gh).ToString
+                strsql = "update gj_compute_result set lb=? where id=?"
                 g_db.SqlParameters.Clear()
                 g_db.SqlParameters.Add(lb)
                 g_db.SqlParameters.Add(dr("id").ToString)
-                g_db.ExecSQLPara(g_str_Sql, True)
+                g_db.ExecSQLPara(strsql, True)
             Next
         End If
     End Sub
@@ -842,14 +842,14 @@ Public Class ProjectSJClass
         g_db.QueryInterfacePara(strsql, ds, "")
         If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim DBCommon_Type As String = dr("typename").ToString
-                Dim DBCommon_Count As String = dr("countitem").ToString
-                Dim idd As String = dr("id").ToString
-                If d.ContainsKey(DBCommon_Type + DBCommon_Count) Then
+                Dim typeName As String = dr("typename").ToString
+                Dim countItem As String = dr("countitem").ToString
+                Dim id As String = dr("id").ToString
+                If d.ContainsKey(typeName + countItem) Then
                     strsql = "update sys_cpt_zdy_detail set countitem =? where id=?"
                     g_db.SqlParameters.Clear()
-                    g_db.SqlParameters.Add(d(DBCommon_Type + DBCommon_Count))
-                    g_db.SqlParameters.Add(idd)
+                    g_db.SqlParameters.Add(d(typeName + countItem))
+                    g_db.SqlParameters.Add(id)
                     g_db.ExecSQLPara(strsql, True)
                 End If
             Next
@@ -860,14 +860,14 @@ Public Class ProjectSJClass
         g_db.QueryInterfacePara(strsql, ds, "")
         If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim DBCommon_Type As String = dr("typename").ToString
-                Dim DBCommon_Count As String = dr("countitem").ToString
-                Dim idd As String = dr("id").ToString
-                If d.ContainsKey(DBCommon_Type + DBCommon_Count) Then
+                Dim typeName As String = dr("typename").ToString
+                Dim countItem As String = dr("countitem").ToString
+                Dim id As String = dr("id").ToString
+                If d.ContainsKey(typeName + countItem) Then
                     strsql = "update sys_cpt_item_detail set countitem =? where id=?"
                     g_db.SqlParameters.Clear()
-                    g_db.SqlParameters.Add(d(DBCommon_Type + DBCommon_Count))
-                    g_db.SqlParameters.Add(idd)
+                    g_db.SqlParameters.Add(d(typeName + countItem))
+                    g_db.SqlParameters.Add(id)
                     g_db.ExecSQLPara(strsql, True)
                 End If
             Next
@@ -879,14 +879,14 @@ Public Class ProjectSJClass
         g_db.QueryInterfacePara(strsql, ds, "")
         If ds IsNot Nothing AndAlso ds.Tables.Count > 0 Then
             For Each dr As DataRow In ds.Tables(0).Rows
-                Dim DBCommon_Type As String = dr("typename").ToString
-                Dim DBCommon_Count As String = dr("countitem").ToString
-                Dim idd As String = dr("id").ToString
-                If d.ContainsKey(DBCommon_Type + DBCommon_Count) Then
+                Dim typeName As String = dr("typename").ToString
+                Dim countItem As String = dr("countitem").ToString
+                Dim id As String = dr("id").ToString
+                If d.ContainsKey(typeName + countItem) Then
                     strsql = "update pub_cpt_item_detail set countitem =? where id=?"
                     g_db.SqlParameters.Clear()
-                    g_db.SqlParameters.Add(d(DBCommon_Type + DBCommon_Count))
-                    g_db.SqlParameters.Add(idd)
+                    g_db.SqlParameters.Add(d(typeName + countItem))
+                    g_db.SqlParameters.Add(id)
                     g_db.ExecSQLPara(strsql, True)
                 End If
             Next
@@ -1080,11 +1080,11 @@ Public Class ProjectSJClass
     Public Sub execNodeXml(ByVal node As Xml.XmlNode, ByVal g_db As SqlDB.DbClass)
         ' Each child of the criterion node is cast to XmlElement, so every child must be an
         ' element.
-        Dim nodelist As IEnumerator = node.GetEnumerator()
-        While nodelist.MoveNext()
-            Dim nodezow As Xml.XmlElement = nodelist.Current
+        Dim nodeEnumerator As IEnumerator = node.GetEnumerator()
+        While nodeEnumerator.MoveNext()
+            Dim sqlElement As Xml.XmlElement = nodeEnumerator.Current
 
-            Dim sqlValue As String = nodezow.GetAttribute("sqlValue")
+            Dim sqlValue As String = sqlElement.GetAttribute("sqlValue")
             ' The sqlValue attribute may hold several statements separated by ";". Empty pieces,
             ' such as after a trailing semicolon, are skipped.
             Dim sqlList As List(Of String) = sqlValue.Split(";").ToList
@@ -1127,32 +1127,32 @@ Public Class ProjectSJClass
 
         ' Both shape tables were already emptied above. If the XML file cannot be loaded, they
         ' stay empty.
-        Dim modelxmlList As Xml.XmlDocument = docConfig.loadXml(filepath)
-        If (modelxmlList Is Nothing) Then
+        Dim modelXmlDoc As Xml.XmlDocument = docConfig.loadXml(filepath)
+        If (modelXmlDoc Is Nothing) Then
             Exit Sub
         End If
 
-        Dim docRoot As Xml.XmlElement = modelxmlList.DocumentElement()
+        Dim docRoot As Xml.XmlElement = modelXmlDoc.DocumentElement()
         Dim mlist As Xml.XmlNodeList = docRoot.GetElementsByTagName("criterion")
 
         For m = 0 To mlist.Count - 1
-            Dim childmlist As Xml.XmlElement = mlist.Item(m)
+            Dim criterionElement As Xml.XmlElement = mlist.Item(m)
 
-            Dim mParamslist As Xml.XmlNodeList = childmlist.GetElementsByTagName("Params")
+            Dim mParamslist As Xml.XmlNodeList = criterionElement.GetElementsByTagName("Params")
             ' One gj_dg_graphy row is written per Params element. A criterion with two Params
             ' elements gets two shape rows with the same name.
             For mp = 0 To mParamslist.Count - 1
-                Dim mpa As Xml.XmlElement = mParamslist.Item(mp)
-                Dim mParamlist As Xml.XmlNodeList = mpa.GetElementsByTagName("Param")
+                Dim paramsElement As Xml.XmlElement = mParamslist.Item(mp)
+                Dim mParamlist As Xml.XmlNodeList = paramsElement.GetElementsByTagName("Param")
                 ' The id is max(id)+1, read again before every insert. Each insert must reach the
                 ' table before the next id is asked for.
                 Dim graphyid As Integer = GetNextGj_dg_graphy_paramId("gj_dg_graphy", g_db)
                 ' The name is normalised through CInt, as in InsertZdyGJ.
-                Dim name As String = CInt(childmlist.GetAttribute("Name")).ToString
-                Dim jss As String = childmlist.GetAttribute("jss")
-                Dim zs As String = childmlist.GetAttribute("zs")
-                Dim wg As String = childmlist.GetAttribute("wg")
-                Dim wqz As String = childmlist.GetAttribute("wqz")
+                Dim name As String = CInt(criterionElement.GetAttribute("Name")).ToString
+                Dim jss As String = criterionElement.GetAttribute("jss")
+                Dim zs As String = criterionElement.GetAttribute("zs")
+                Dim wg As String = criterionElement.GetAttribute("wg")
+                Dim wqz As String = criterionElement.GetAttribute("wqz")
                 strsql = "insert into gj_dg_graphy values(?,?,?,?,?,?,?,?)"
                 g_db.SqlParameters.Clear()
                 g_db.SqlParameters.Add(graphyid)
@@ -1165,14 +1165,14 @@ Public Class ProjectSJClass
                 g_db.SqlParameters.Add(wqz)
                 g_db.ExecSQLPara(strsql, True, Nothing)
                 For k As Integer = 0 To mParamlist.Count - 1
-                    Dim nodezow As Xml.XmlElement = mParamlist.Item(k)
+                    Dim paramElement As Xml.XmlElement = mParamlist.Item(k)
 
-                    Dim x As String = nodezow.GetAttribute("x")
+                    Dim x As String = paramElement.GetAttribute("x")
 
-                    Dim y As String = nodezow.GetAttribute("y")
+                    Dim y As String = paramElement.GetAttribute("y")
 
-                    Dim paramname As String = nodezow.GetAttribute("Name")
-                    Dim def As String = nodezow.GetAttribute("default")
+                    Dim paramname As String = paramElement.GetAttribute("Name")
+                    Dim def As String = paramElement.GetAttribute("default")
                     ' The parameters go in positionally: id, graphyid, x, y, default, name. The
                     ' table's column order must match.
                     strsql = "insert into gj_dg_graphy_param values(?,?,?,?,?,?)"
@@ -1189,16 +1189,16 @@ Public Class ProjectSJClass
             Next
         Next
     End Sub
-    Private Function GetNextGj_dg_graphy_paramId(ByVal tabelName As String, ByVal g_db As DbClass) As Integer
+    Private Function GetNextGj_dg_graphy_paramId(ByVal tableName As String, ByVal g_db As DbClass) As Integer
         ' Returns 0 when the query fails and 1 when the table is empty, since max(id) is NULL
         ' then. Otherwise it returns max+1, so a maximum of 41 gives 42.
         Dim ds As DataSet = Nothing
 
 
-        Dim g_str_Sql As String = ""
-        g_str_Sql = "select max(id)  from " + tabelName
+        Dim strsql As String = ""
+        strsql = "select max(id)  from " + tableName
         g_db.SqlParameters.Clear()
-        If Not g_db.QueryInterfacePara(g_str_Sql, ds, "查询构件实例公共数据表不成功！") Then
+        If Not g_db.QueryInterfacePara(strsql, ds, "查询构件实例公共数据表不成功！") Then
             Return 0
         End If
         If IsDBNull(ds.Tables(0).Rows(0)(0)) Then  '表中没有构件信息
