@@ -97,7 +97,6 @@ Public Class ProjectSJClass
         ' earlier read is what lets a value the user already set survive the delete below and be
         ' written back.
         Dim selectsql As String = "select * from " & updatePareTable
-        updateDs = Nothing
         SqlDbOperating.g_db.QueryInterfacePara(selectsql, updateDs, "")
 
         Dim updateParDic As New Dictionary(Of String, List(Of DataRow))
@@ -457,7 +456,7 @@ Public Class ProjectSJClass
                 Dim model As String = dr("model").ToString
                 Dim idstr As String = id + "," + model
                 If formulaSysCol.Contains(idstr) = False Then
-                    formulaSysCol.Add(formula, id + "," + model)
+                    formulaSysCol.Add(formula, idstr)
                 End If
             Next
         End If
@@ -1011,19 +1010,19 @@ Public Class ProjectSJClass
             Dim ishoop As String = dr("ishoop")
             ' The XML formula, when present, replaces the master's jsj.
             If jssCol.Contains(name) = True Then
-                jsj = jssCol(name.ToString).ToString
+                jsj = jssCol(name).ToString
             End If
             Dim wg As String = ""
             If wgCol.Contains(name) Then
-                wg = wgCol(name.ToString).ToString
+                wg = wgCol(name).ToString
             End If
             Dim bz As String = ""
             If bzCol.Contains(name) Then
-                bz = bzCol(name.ToString).ToString
+                bz = bzCol(name).ToString
             End If
             Dim zs As String = ""
             If zsCol.Contains(name) Then
-                zs = zsCol(name.ToString).ToString
+                zs = zsCol(name).ToString
             End If
             strSql = "insert into pub_cpt_zdygjname values(?,?,?,?,?,?,?,?)"
             print_gb.SqlParameters.Clear()
@@ -1050,13 +1049,11 @@ Public Class ProjectSJClass
             vbCrLf & "        a.jtzs,a.dcjts,a.dcjtcd,a.zhujie,a.djfs,a.pid,a.fid,a.type,a.name,a.lb,a.wqtzz,a.wqtzjss," & _
             vbCrLf & "        b.gjlx,b.gjgl,b.hz,b.jh,b.id as itemid,b.shl,b.hz" & _
             vbCrLf & "        from gj_compute_result as a,gj_dg_item b where a.fid=b.id-200000 and a.th='" + th + "' and a.gszj not like '" + jsj + "'"
-        Dim rebarlist As New List(Of NewSteelModule)
         Dim rebarcol As New Collection
         Dim bhCpylcol As Collection = RebarDBClass.GetBHCPLyCol1()
         LoadRebarfromDB(strSql, rebarcol, bhCpylcol, doc)
         For i As Integer = 1 To rebarcol.Count
             Dim rb As NewSteelModule = rebarcol(i)
-            rebarlist.Add(rb)
             rb.Print_hjzl(0)
         Next
     End Sub
@@ -1924,8 +1921,7 @@ vbCrLf + ")"
             Return "0"
         Else
             ' The first row holds the master version number.
-            Dim lastNo As String = ds.Tables(0).Rows(0)(0)
-            Return lastNo
+            Return ds.Tables(0).Rows(0)(0)
         End If
     End Function
     Private Function GetCurNo(ByVal db As DbClass) As String
@@ -1935,8 +1931,7 @@ vbCrLf + ")"
         If Not db.QueryInterfacePara(strSql, ds, "查询数据库版本号出错") Then
             Return "0"
         Else
-            Dim CurNo As String = ds.Tables(0).Rows(0)(0)
-            Return CurNo
+            Return ds.Tables(0).Rows(0)(0)
         End If
     End Function
 
